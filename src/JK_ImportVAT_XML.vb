@@ -7,7 +7,8 @@ Imports System.Xml
 Module JK_ImportVAT_XML
     Public JKDGV As JK_Bibliotekax_4.JKDGV_Class
     ''' <summary>
-    ''' Module-level state shared by every call. It is set to Nothing when a file fails.
+    ''' Module-level state shared by every call. A failed file sets it to Nothing; each read starts
+    ''' it anew.
     ''' </summary>
     Public _Dokumenty As JK_Struktury.Dokumenty_VAT_Class = New JK_Struktury.Dokumenty_VAT_Class
     Public JK_Progres As JK_Bibliotekax_4.JK_Progress = New JK_Bibliotekax_4.JK_Progress
@@ -51,8 +52,9 @@ Module JK_ImportVAT_XML
         End If
 
         _form.Refresh()
-        ' Documents from an earlier run are dropped before new files are read.
-        _Dokumenty.Dokumenty_VAT = Nothing
+        ' Each read starts with a new, empty collection, so documents from an earlier run are
+        ' dropped, and a collection cleared by a failed file is replaced.
+        _Dokumenty = New JK_Struktury.Dokumenty_VAT_Class
         ' The code page name comes from the registry. Encoding.GetEncoding throws on an unknown
         ' name, and this happens before any file is read and outside the per-file handlers.
         Dim Aktualna_strona_kodowa As String =

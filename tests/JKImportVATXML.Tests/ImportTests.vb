@@ -29,4 +29,21 @@ Public Class ImportTests
                 Assert.Empty(Okna)
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub Plik_bez_poprawnej_struktury_XML_pokazuje_blad_a_nastepny_plik_sie_wczytuje()
+        Dim Zly As String = Zapisz("zly.xml", "<ROOT><DOKUMENT></ROOT>")
+        Dim Dobry As String = Zapisz("dobry.xml", Dwa_Dokumenty)
+        Uruchom(
+            Sub(Okno)
+                Wczytaj(Okno, Zly)
+                Assert.Equal({"Błąd struktury XML"}, Okna)
+                Assert.Equal(0, Okno.DataGridView1.RowCount)
+                Assert.Equal("Rozpocznij import", Okno.Button_Zapisz.Text)
+                Assert.False(Okno.Button_Zapisz.Enabled)
+                Wczytaj(Okno, Dobry)
+                Assert.Equal(2, Okno.DataGridView1.RowCount)
+                Assert.Equal("Rozpocznij import, liczba dokumentów: 2", Okno.Button_Zapisz.Text)
+            End Sub)
+    End Sub
 End Class

@@ -11,9 +11,27 @@ Friend Module Uzytkownik
     ''' <summary>The titles of the other windows (the folder dialog, messages), each closed with OK.</summary>
     Public ReadOnly Okna As New List(Of String)
 
+    ' Every window lives on one thread, for the module's progress window is made once, on the
+    ' thread that first reads.
+    Private ReadOnly Zadania As New Collections.Concurrent.BlockingCollection(Of Action)
+    Private ReadOnly Watek As Thread = Watek_Okien()
+
+    Private Function Watek_Okien() As Thread
+        Dim W As New Thread(Sub()
+                                For Each Zadanie As Action In Zadania.GetConsumingEnumerable
+                                    Zadanie()
+                                Next
+                            End Sub) With {.IsBackground = True}
+        W.SetApartmentState(ApartmentState.STA)
+        W.Start()
+        Return W
+    End Function
+
     Public Sub Uruchom(ByVal Dzialanie As Action(Of Form1))
         Dim Blad As Exception = Nothing
-        Dim Watek As New Thread(
+        Dim Koniec As New ManualResetEventSlim
+        Okna.Clear()
+        Zadania.Add(
             Sub()
                 Dim Zegar As New System.Windows.Forms.Timer With {.Interval = 100}
                 AddHandler Zegar.Tick, Sub() Odpowiedz()
@@ -27,12 +45,10 @@ Friend Module Uzytkownik
                     Blad = ex
                 Finally
                     Zegar.Dispose()
+                    Koniec.Set()
                 End Try
             End Sub)
-        Okna.Clear()
-        Watek.SetApartmentState(ApartmentState.STA)
-        Watek.Start()
-        Watek.Join()
+        Koniec.Wait()
         If Blad IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(Blad).Throw()
     End Sub
 
