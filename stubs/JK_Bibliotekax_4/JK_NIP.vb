@@ -12,8 +12,8 @@ Public Module JK_NIP
     ''' <summary>The Polish name of the EU member state with this code, in any case; "" for any other
     ''' code.</summary>
     Public Function JK_Oddaj_Kraj_UE_Nazwa(ByVal Kod As String) As String
-        Dim Nazwa As String = ""
-        If Kod IsNot Nothing Then Kraje_UE.TryGetValue(Kod.Trim.ToUpper, Nazwa)
+        Dim Nazwa As String = Nothing
+        If Kod Is Nothing OrElse Not Kraje_UE.TryGetValue(Kod.Trim.ToUpper, Nazwa) Then Return ""
         Return Nazwa
     End Function
 End Module
