@@ -7,8 +7,7 @@ Imports System.Xml
 Module JK_ImportVAT_XML
     Public JKDGV As JK_Bibliotekax_4.JKDGV_Class
     ''' <summary>
-    ''' Module-level state shared by every call. A failed file sets it to Nothing; each read starts
-    ''' it anew.
+    ''' Module-level state shared by every call. Each read and each failed file start it anew.
     ''' </summary>
     Public _Dokumenty As JK_Struktury.Dokumenty_VAT_Class = New JK_Struktury.Dokumenty_VAT_Class
     Public JK_Progres As JK_Bibliotekax_4.JK_Progress = New JK_Bibliotekax_4.JK_Progress
@@ -289,8 +288,8 @@ Module JK_ImportVAT_XML
                                                                             Next
                                                                         Case "STAWKA_VAT".ToUpper
                                                                             ' Holds the raw STAWKA text so the FLAGA branch can
-                                                                            ' test for NP or ZW.
-                                                                            Dim _ff_strstwa As String
+                                                                            ' test for NP or ZW. It starts empty in each block.
+                                                                            Dim _ff_strstwa As String = ""
                                                                             For Each el5 As Object In _el4
                                                                                 Dim _el5 As XmlElement = el5
                                                                                 Select Case _el5.Name.ToUpper
@@ -310,7 +309,7 @@ Module JK_ImportVAT_XML
                                                                                         End Try
                                                                                     Case "FLAGA".ToUpper
                                                                                         ' A text rate in STAWKA takes priority over the
-                                                                                        ' numeric FLAGA code. This needs STAWKA to come
+                                                                                        ' numeric FLAGA code only when STAWKA comes
                                                                                         ' before FLAGA inside STAWKA_VAT, because
                                                                                         ' _ff_strstwa is only set when STAWKA is read. The
                                                                                         ' dot forms "NP." and "ZW." are accepted as well.
@@ -649,10 +648,11 @@ Module JK_ImportVAT_XML
                         End If
                     Next
 
-                    ' The count covers every file read so far in this run, because the collection
-                    ' is cleared once before the loop, not per file.
+                    ' The count covers every file read so far in this run since the last failed
+                    ' file, because the collection is cleared before the loop and by a failed file,
+                    ' not per file. A file with no documents gives 0.
                     _form.Button_Zapisz.Text = "Rozpocznij import, liczba dokumentów: " _
-                                      & _Dokumenty.Dokumenty_VAT.Length
+                                      & If(_Dokumenty.Dokumenty_VAT Is Nothing, 0, _Dokumenty.Dokumenty_VAT.Length)
 
                     _form.Button_Zapisz.Refresh()
                     ' The import button is enabled only after a file has been read without error.
@@ -668,9 +668,10 @@ Module JK_ImportVAT_XML
                                              "", JK_Funkcje_Graficzne._Button_Ikona.Brak, True, -1,
                                              DialogResult.OK, -1, "", JK_Funkcje_Graficzne._Button_Ikona.Brak, Nothing)
                     _form.Button_Zapisz.Text = "Rozpocznij import"
-                    ' Clearing the collection means the grid at the end shows nothing, including
-                    ' documents from files read before this one.
-                    _Dokumenty = Nothing
+                    _form.Button_Zapisz.Enabled = False
+                    ' Clearing the collection drops the documents of this file and of the files
+                    ' read before it; the files after it are still read.
+                    _Dokumenty = New JK_Struktury.Dokumenty_VAT_Class
                 End Try
             Catch ex As Exception
                 JK_Progres_Ukryj(JK_Progres)
@@ -682,17 +683,17 @@ Module JK_ImportVAT_XML
                                              "", JK_Funkcje_Graficzne._Button_Ikona.Brak, True, -1,
                                              DialogResult.OK, -1, "", JK_Funkcje_Graficzne._Button_Ikona.Brak, Nothing)
                 _form.Button_Zapisz.Text = "Rozpocznij import"
-                ' Same as the decoding handler: the collection is cleared and the final grid comes
-                ' up empty.
-                _Dokumenty = Nothing
+                _form.Button_Zapisz.Enabled = False
+                ' Same as the decoding handler: the collection is cleared.
+                _Dokumenty = New JK_Struktury.Dokumenty_VAT_Class
             End Try
 
         Next
         ' Filters are removed before the grid is reloaded, so the new rows are not hidden by an
         ' earlier filter.
         JKDGV.Usun_Filtry_DGV()
-        ' The collection is Nothing after any failed file, and Dokumenty_VAT is Nothing when
-        ' nothing was added. Either way an empty grid is shown.
+        ' Dokumenty_VAT is Nothing when nothing was added since the start or the last failed file.
+        ' Then an empty grid is shown.
         If IsNothing(_Dokumenty) = False AndAlso IsNothing(_Dokumenty.Dokumenty_VAT) = False Then
             JKDGV.Odswiez_DGV(True, _Dokumenty.Dokumenty_VAT, False)
         Else

@@ -29,6 +29,8 @@ Public Class ImportTests
                 Assert.Equal("FZ/7/2024", Okno.DataGridView1.Rows(1).Cells("NrDokumentu").Value)
                 Assert.Equal("Rozpocznij import, liczba dokumentów: 2", Okno.Button_Zapisz.Text)
                 Assert.True(Okno.Button_Zapisz.Enabled)
+                Wczytaj(Okno, Zapisz("kontrahenci.xml", "<ROOT><KONTRAHENCI><KONTRAHENT/></KONTRAHENCI></ROOT>"))
+                Assert.Equal("Rozpocznij import, liczba dokumentów: 0", Okno.Button_Zapisz.Text)
                 Assert.Empty(Okna)
             End Sub)
     End Sub
