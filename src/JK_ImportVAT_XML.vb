@@ -289,15 +289,15 @@ Module JK_ImportVAT_XML
                                                                         Case "STAWKA_VAT".ToUpper
                                                                             ' Holds the raw STAWKA text so the FLAGA branch can
                                                                             ' test for NP or ZW. It starts empty in each block.
-                                                                            Dim _ff_strstwa As String = ""
+                                                                            Dim _Stawka_Tekst As String = ""
                                                                             For Each el5 As Object In _el4
                                                                                 Dim _el5 As XmlElement = el5
                                                                                 Select Case _el5.Name.ToUpper
                                                                                     Case "STAWKA".ToUpper
-                                                                                        _ff_strstwa = _el5.InnerText.Trim
+                                                                                        _Stawka_Tekst = _el5.InnerText.Trim
                                                                                         ' A text rate such as "zw" or "np" fails CDbl, so
                                                                                         ' the rate becomes 0. The raw text is still kept in
-                                                                                        ' _ff_strstwa for the FLAGA branch.
+                                                                                        ' _Stawka_Tekst for the FLAGA branch.
                                                                                         Try
                                                                                             ' The dot is swapped for a comma because CDbl parses
                                                                                             ' with the current culture, which must use a comma
@@ -311,11 +311,11 @@ Module JK_ImportVAT_XML
                                                                                         ' A text rate in STAWKA takes priority over the
                                                                                         ' numeric FLAGA code only when STAWKA comes
                                                                                         ' before FLAGA inside STAWKA_VAT, because
-                                                                                        ' _ff_strstwa is only set when STAWKA is read. The
+                                                                                        ' _Stawka_Tekst is only set when STAWKA is read. The
                                                                                         ' dot forms "NP." and "ZW." are accepted as well.
-                                                                                        If _ff_strstwa.ToUpper = "NP" Or _ff_strstwa.ToUpper = "NP." Then
+                                                                                        If _Stawka_Tekst.ToUpper = "NP" Or _Stawka_Tekst.ToUpper = "NP." Then
                                                                                             _Pozycja_Vat.StawkaVAT_Flaga = JK_Struktury.StawkaVAT_Flaga_Enum.Nie_podlega
-                                                                                        ElseIf _ff_strstwa.ToUpper = "ZW" Or _ff_strstwa.ToUpper = "ZW." Then
+                                                                                        ElseIf _Stawka_Tekst.ToUpper = "ZW" Or _Stawka_Tekst.ToUpper = "ZW." Then
                                                                                             _Pozycja_Vat.StawkaVAT_Flaga = JK_Struktury.StawkaVAT_Flaga_Enum.Zwolniona
                                                                                         Else
                                                                                             ' Numeric flag codes are used only when the rate
