@@ -58,7 +58,7 @@ Module JK_ImportVAT_XML
         ' name, and this happens before any file is read and outside the per-file handlers.
         Dim Aktualna_strona_kodowa As String =
         JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Typ kodowania znaków", False).ToString.Trim
-        Dim kodowaneUEF8 As Encoding = Encoding.GetEncoding(Aktualna_strona_kodowa)
+        Dim Kodowanie_Znakow As Encoding = Encoding.GetEncoding(Aktualna_strona_kodowa)
 
         For Each Plik As String In Pliki
             ' The progress window is shown again for each file, because every handler below hides
@@ -67,15 +67,15 @@ Module JK_ImportVAT_XML
             Try
                 ' The file is decoded with the configured code page, not with the XML declaration.
                 ' LoadXml then receives an already decoded string.
-                Dim sr As New IO.StreamReader(Plik, kodowaneUEF8)
+                Dim sr As New IO.StreamReader(Plik, Kodowanie_Znakow)
                 ' The whole file is read into memory and the reader is closed before parsing.
-                Dim reader As String = sr.ReadToEnd()
+                Dim Tekst_XML As String = sr.ReadToEnd()
                 sr.Close()
                 Dim xmlDoc As New XmlDocument
                 ' Malformed XML throws here and is reported by the outer handler as "Błąd
                 ' struktury XML". Errors while mapping elements are reported by the inner handler
                 ' instead.
-                xmlDoc.LoadXml(reader)
+                xmlDoc.LoadXml(Tekst_XML)
                 ' This handler covers mapping XML to documents. Any exception here discards all
                 ' collected documents.
                 Try
