@@ -377,7 +377,7 @@ Module JK_ImportVAT_XML
                                                     ' skipped without falling into Case Else.
                                                     Case "KODY_JPK".ToUpper
                                                     Case "ATRYBUTY".ToUpper
-                                                    Case Else : _el2.Name.ToUpper() : oo()
+                                                    Case Else : oo()
                                                 End Select
                                             Next
                                             ' The document is added even when it has no NAGLOWEK
@@ -507,11 +507,11 @@ Module JK_ImportVAT_XML
                                                                     Next
                                                                 Case "KODY_JPK".ToUpper
                                                                 Case "ATRYBUTY".ToUpper
-                                                                Case Else : _el3.Name.ToUpper() : oo()
+                                                                Case Else : oo()
                                                             End Select
                                                         Next
                                                         _Dokumenty.AddNew(_Rejestry)
-                                                    Case Else : _el2.Name.ToUpper() : oo()
+                                                    Case Else : oo()
                                                 End Select
                                             Next
                                         ElseIf el1.Name.ToUpper = "REJESTRY_ZAKUPU_VAT".ToUpper Then
@@ -633,14 +633,14 @@ Module JK_ImportVAT_XML
                                                                     Next
                                                                 Case "KODY_JPK".ToUpper
                                                                 Case "ATRYBUTY".ToUpper
-                                                                Case Else : _el3.Name.ToUpper() : oo()
+                                                                Case Else : oo()
                                                             End Select
                                                         Next
                                                         _Dokumenty.AddNew(_Rejestry)
-                                                    Case Else : _el2.Name.ToUpper() : oo()
+                                                    Case Else : oo()
                                                 End Select
                                             Next
-                                        Else : el1.Name.ToUpper() : oo()
+                                        Else : oo()
                                         End If
                                     End If
                                 Next
