@@ -136,8 +136,7 @@ Module JK_ImportVAT_XML
                                                                     _Dokument_VAT.DataOperacji = _el3.InnerText.Trim
                                                                 Case "DATA_DOKUMENTU_KSEF".ToUpper
                                                                     _Dokument_VAT.Numer_KSeF = _el3.InnerText.Trim
-                                                                Case "DATA_DOKUMENTU_KSEF_P1".ToUpper _
-                                                                     : _Dokument_VAT.Data_Repozytorium = _el3.InnerText.Trim
+                                                                Case "DATA_DOKUMENTU_KSEF_P1".ToUpper : _Dokument_VAT.Data_Repozytorium = _el3.InnerText.Trim
                                                                 Case "NUMER_PELNY".ToUpper
                                                                     _Dokument_VAT.NrDokumentu = _el3.InnerText.Trim
                                                                 Case "KOREKTA".ToUpper
