@@ -693,7 +693,7 @@ Module JK_ImportVAT_XML
         JKDGV.Usun_Filtry_DGV()
         ' Dokumenty_VAT is Nothing when nothing was added since the start or the last failed file.
         ' Then an empty grid is shown.
-        If IsNothing(_Dokumenty) = False AndAlso IsNothing(_Dokumenty.Dokumenty_VAT) = False Then
+        If IsNothing(_Dokumenty.Dokumenty_VAT) = False Then
             JKDGV.Odswiez_DGV(True, _Dokumenty.Dokumenty_VAT, False)
         Else
             JKDGV.Odswiez_DGV(True, Nothing, False)
